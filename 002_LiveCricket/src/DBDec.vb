@@ -231,6 +231,8 @@ Public Class DBDec
         seconds
         minutes
         hours
+        Automatic
+        Custom
     End Enum
 
     ''' <summary>
@@ -265,6 +267,7 @@ Public Class DBDec
         Test
         T20
         Unknown
+        LimitedOvers
     End Enum
 
     ''' <summary>

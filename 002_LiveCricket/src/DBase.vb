@@ -83,7 +83,7 @@ Public Class DBase
     ''' True only when at least one row changed; an UPDATE matching no rows returns False, the same
     ''' as a failure.
     ''' </summary>
-    Public Shared Function ExecuteQuery(ByVal sql As String) As Boolean
+    Public Shared Function ExecuteQuery(ByVal sql As String, ByVal ParamArray values() As Object) As Boolean
         Dim cmd As System.Data.SQLite.SQLiteCommand = Nothing
 
         Try
@@ -92,6 +92,10 @@ Public Class DBase
                 Dim bool As Boolean = OpenDBConnection()
                 cmd = dbConn.CreateCommand()
                 cmd.CommandText = sql
+                ' The values fill the parameters @p0, @p1 … of the sql in turn.
+                For i As Integer = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, values(i))
+                Next
                 Dim RecordsAffected As Integer = cmd.ExecuteNonQuery()
 
                 If RecordsAffected > 0 Then

@@ -158,7 +158,7 @@ Friend MustInherit Class FeedReader
             Return enum_MatchType.Test
 
         Else
-            Return enum_MatchType.Cricket
+            Return enum_MatchType.LimitedOvers
 
         End If
     End Function
