@@ -1,20 +1,21 @@
 ' STAND-IN for the System.Data.SQLite package, built where its native library has no codec
 ' (Linux) or does not exist (Arm). It holds only the members that DBase calls and hands every
-' call on to Mono's own Mono.Data.Sqlite over the system's libsqlite3. A password is taken and,
-' with no codec to be had, not applied: the database file is not encrypted.
-Imports Mono.Data.Sqlite
+' call on to Mono's own Mono.Data.Sqlite (Native below: VB names ignore case) over the system's
+' libsqlite3. A password is taken and, with no codec to be had, not applied: the database file
+' is not encrypted.
+Imports Native = Mono.Data.Sqlite
 
 Public Class SQLiteConnection
     Implements IDisposable
 
-    Friend ReadOnly Inner As SqliteConnection
+    Friend ReadOnly Inner As Native.SqliteConnection
 
     Public Sub New(ByVal connectionString As String)
         Dim builder As New Common.DbConnectionStringBuilder()
         builder.ConnectionString = connectionString
         builder.Remove("Password")
         If builder.ContainsKey("Data Source") Then builder("Data Source") = LocalPath(builder("Data Source").ToString)
-        Inner = New SqliteConnection(builder.ConnectionString)
+        Inner = New Native.SqliteConnection(builder.ConnectionString)
     End Sub
 
     Public ReadOnly Property State As ConnectionState
@@ -63,9 +64,9 @@ End Class
 Public Class SQLiteCommand
     Implements IDisposable
 
-    Private ReadOnly Inner As SqliteCommand
+    Private ReadOnly Inner As Native.SqliteCommand
 
-    Friend Sub New(ByVal command As SqliteCommand)
+    Friend Sub New(ByVal command As Native.SqliteCommand)
         Inner = command
         Parameters = New SQLiteParameterCollection(command)
     End Sub
@@ -95,9 +96,9 @@ Public Class SQLiteCommand
 End Class
 
 Public Class SQLiteParameterCollection
-    Private ReadOnly Command As SqliteCommand
+    Private ReadOnly Command As Native.SqliteCommand
 
-    Friend Sub New(ByVal command As SqliteCommand)
+    Friend Sub New(ByVal command As Native.SqliteCommand)
         Me.Command = command
     End Sub
 
@@ -107,10 +108,10 @@ Public Class SQLiteParameterCollection
 End Class
 
 Public Class SQLiteDataAdapter
-    Private ReadOnly Inner As SqliteDataAdapter
+    Private ReadOnly Inner As Native.SqliteDataAdapter
 
     Public Sub New(ByVal commandText As String, ByVal connection As SQLiteConnection)
-        Inner = New SqliteDataAdapter(commandText, connection.Inner)
+        Inner = New Native.SqliteDataAdapter(commandText, connection.Inner)
     End Sub
 
     Public Function Fill(ByVal dataSet As DataSet) As Integer
