@@ -214,6 +214,17 @@ Partial Public Class dialogFeedback
                     btnReportBug.Content = "Submit this BUG!"
                     btnReportBug.IsEnabled = True
                 End If
+            Case Webpost.Enum_FeedbackType.Link
+                IsEnabled = True
+                If success Then
+                    guiMessage.guiMessageBox.Show(Me, "Tell a Friend successfully sent.", "Thank you for telling your friend about LiveCricket.", "LiveCricket", MessageBoxButton.OK, MessageBoxImage.Asterisk, MessageBoxResult.OK)
+                    Close()
+                Else
+                    guiMessage.guiMessageBox.Show(Me, "Tell a Friend not sent!", "Sorry but we are unable to submit the message at this time, it may be your internet connection problem or our webserver may be unreachable." & vbCrLf & vbCrLf & "We appreciate your time so, please try again later.", "LiveCricket", MessageBoxButton.OK, MessageBoxImage.Exclamation, MessageBoxResult.OK)
+
+                    btnTAF_submit.Content = "Submit"
+                    btnTAF_submit.IsEnabled = True
+                End If
 
         End Select
 
@@ -313,6 +324,8 @@ Partial Public Class dialogFeedback
             Cursor = Cursors.Wait
 
             post = New Zalsalor.Intrn.Webpost
+
+            post.PostFeedbackAsync(Webpost.Enum_FeedbackType.Link, "LiveCricket", txtTAF_yourname.Text.Trim, "LiveCricket", txtTAF_friendemail.Text.Trim, txtTAF_friendname.Text.Trim, txtTAF_youremail.Text.Trim, txtTAF_yourname.Text.Trim & " (" & txtTAF_youremail.Text.Trim & ") tells you about LiveCricket Ball-by-Ball Desktop Scorecard and ScoreTicker.")
 
             IsEnabled = False
 

@@ -641,6 +641,9 @@ Partial Public Class mainLiveCricket
                 dialog.Owner = Me
                 dialog.ShowDialog()
             Case "mnuTAF"
+                dialog.tabTellaFriend.IsSelected = True
+                dialog.Owner = Me
+                dialog.ShowDialog()
         End Select
     End Sub
 
