@@ -34,18 +34,18 @@ Class dialogScorecard
         ' inningsClicked at its previous value, which on first load is the enum's default.
         Select Case liveScorecardFeed.CurrentScores.curr_inningsno
             Case "1"
-                inningsClicked = DBDec.enumInningsType.Innings1
+                inningsClicked = DBDec.enumInningsType.Innings01
             Case "2"
-                inningsClicked = DBDec.enumInningsType.Innings2
+                inningsClicked = DBDec.enumInningsType.Innings02
             Case "3"
-                inningsClicked = DBDec.enumInningsType.Innings3
+                inningsClicked = DBDec.enumInningsType.Innings03
             Case "4"
-                inningsClicked = DBDec.enumInningsType.Innings4
+                inningsClicked = DBDec.enumInningsType.Innings04
         End Select
 
         Call CallRefreshScorecard(liveScorecardFeed)
 
-        If common.AppCFG.UpdateFreqType <> DBDec.enumUpdateDurationType.NONE Then
+        If common.AppCFG.UpdateFreqType <> DBDec.enumUpdateDurationType.manual Then
         End If
 
     End Sub
@@ -72,16 +72,16 @@ Class dialogScorecard
     ''' </summary>
     Private Sub updateLiveScorecard()
         Try
-            If common.AppCFG.UpdateFreqType = DBDec.enumUpdateDurationType.NONE Then
+            If common.AppCFG.UpdateFreqType = DBDec.enumUpdateDurationType.manual Then
                 tblRefresh.Visibility = Visibility.Visible
             Else
                 tblRefresh.Visibility = Visibility.Collapsed
             End If
 
-            ' In limited-overs matches all four innings objects are read for their team names. In
-            ' other matches only the first two labels are set, and labels 3 and 4 keep whatever
+            ' A Test has four innings, and all four innings objects are read for their team names.
+            ' In other matches only the first two labels are set, and labels 3 and 4 keep whatever
             ' text they had.
-            If liveScorecardFeed.Match.MatchType = DBDec.enum_MatchType.LimitedOvers Then
+            If liveScorecardFeed.Match.MatchType = DBDec.enum_MatchType.Test Then
                 tblInnings1.Text = liveScorecardFeed.Innings01.BattingTeamName & " 1st Inn."
                 tblInnings2.Text = liveScorecardFeed.Innings02.BattingTeamName & " 1st Inn."
                 tblInnings3.Text = liveScorecardFeed.Innings03.BattingTeamName & " 2nd Inn."
@@ -150,7 +150,7 @@ Class dialogScorecard
             ' everything below reads from it.
             Dim innNo As DBDec.type_Innings = Nothing
             Select Case inningsClicked
-                Case DBDec.enumInningsType.Innings1
+                Case DBDec.enumInningsType.Innings01
                     ' FindResource returns Object; assigning it to Foreground relies on late-bound
                     ' conversion to a Brush. The keys must match the resources declared in the
                     ' window XAML.
@@ -159,19 +159,19 @@ Class dialogScorecard
                     tblInnings3.Foreground = Me.FindResource("TextForegroundColor")
                     tblInnings4.Foreground = Me.FindResource("TextForegroundColor")
                     innNo = liveScorecardFeed.Innings01
-                Case DBDec.enumInningsType.Innings2
+                Case DBDec.enumInningsType.Innings02
                     tblInnings1.Foreground = Me.FindResource("TextForegroundColor")
                     tblInnings2.Foreground = Me.FindResource("TextForegroundColor_Selected")
                     tblInnings3.Foreground = Me.FindResource("TextForegroundColor")
                     tblInnings4.Foreground = Me.FindResource("TextForegroundColor")
                     innNo = liveScorecardFeed.Innings02
-                Case DBDec.enumInningsType.Innings3
+                Case DBDec.enumInningsType.Innings03
                     tblInnings1.Foreground = Me.FindResource("TextForegroundColor")
                     tblInnings2.Foreground = Me.FindResource("TextForegroundColor")
                     tblInnings3.Foreground = Me.FindResource("TextForegroundColor_Selected")
                     tblInnings4.Foreground = Me.FindResource("TextForegroundColor")
                     innNo = liveScorecardFeed.Innings03
-                Case DBDec.enumInningsType.Innings4
+                Case DBDec.enumInningsType.Innings04
                     tblInnings1.Foreground = Me.FindResource("TextForegroundColor")
                     tblInnings2.Foreground = Me.FindResource("TextForegroundColor")
                     tblInnings3.Foreground = Me.FindResource("TextForegroundColor")
@@ -800,22 +800,22 @@ Class dialogScorecard
     ''' on the UI thread, Dispatcher.Invoke runs the rebuild immediately.
     ''' </summary>
     Private Sub tblInnings1_MouseDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs)
-        inningsClicked = DBDec.enumInningsType.Innings1
+        inningsClicked = DBDec.enumInningsType.Innings01
         dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Forms.MethodInvoker(AddressOf ProcessScorecard))
     End Sub
 
     Private Sub tblInnings2_MouseDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs)
-        inningsClicked = DBDec.enumInningsType.Innings2
+        inningsClicked = DBDec.enumInningsType.Innings02
         dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Forms.MethodInvoker(AddressOf ProcessScorecard))
     End Sub
 
     Private Sub tblInnings3_MouseDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs)
-        inningsClicked = DBDec.enumInningsType.Innings3
+        inningsClicked = DBDec.enumInningsType.Innings03
         dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Forms.MethodInvoker(AddressOf ProcessScorecard))
     End Sub
 
     Private Sub tblInnings4_MouseDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs)
-        inningsClicked = DBDec.enumInningsType.Innings4
+        inningsClicked = DBDec.enumInningsType.Innings04
         dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New Forms.MethodInvoker(AddressOf ProcessScorecard))
     End Sub
 
@@ -823,7 +823,7 @@ Class dialogScorecard
     End Sub
 
     Private Sub tblRefresh_MouseLeftButtonDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
-        If common.AppCFG.UpdateFreqType = DBDec.enumUpdateDurationType.NONE Then
+        If common.AppCFG.UpdateFreqType = DBDec.enumUpdateDurationType.manual Then
         End If
     End Sub
 
@@ -837,10 +837,10 @@ Class dialogScorecard
 
     Private Sub btnTweet_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
         ' Passing a URL to Process.Start opens it in the default browser.
-        Diagnostics.Process.Start("http://twitter.com/intent/tweet?text=LiveCricket Ball-by-Ball Desktop Scorecard and ScoreTicker&url=http://scoreboard-app.example/")
+        Process.Start("http://twitter.com/intent/tweet?text=LiveCricket Ball-by-Ball Desktop Scorecard and ScoreTicker&url=http://scoreboard-app.example/")
     End Sub
 
     Private Sub btnFB_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
-        Diagnostics.Process.Start("http://www.facebook.com/sharer.php?u=http://scoreboard-app.example/")
+        Process.Start("http://www.facebook.com/sharer.php?u=http://scoreboard-app.example/")
     End Sub
 End Class

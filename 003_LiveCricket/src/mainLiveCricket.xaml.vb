@@ -358,7 +358,7 @@ Partial Public Class mainLiveCricket
             If UpdateDownloadURL <> "" Then
                 updateParam = "URL:" & UpdateDownloadURL
             Else
-                updateParam = DBDec.updateZipParam
+                updateParam = "URL:" & DBDec.updateZipParam
             End If
 
             updateParam = updateParam & " MainExe:" & My.Application.Info.AssemblyName & ".exe"

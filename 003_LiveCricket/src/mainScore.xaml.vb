@@ -144,7 +144,7 @@ Public Class mainScore
         ' On the first data the main window is restored to Normal and then hidden, so only the
         ' ticker shows. FinalTask shows it again on exit.
         If boolInitialLoading = True Then
-            Dim win As Window = App.Current.MainWindow
+            Dim win As Window = Application.Current.MainWindow
             win.WindowState = WindowState.Normal
             common.LoadingScore(False)
             win.Hide()
@@ -205,7 +205,7 @@ Public Class mainScore
                 If liveScorecard.Match.State = "preview" Then
                     If liveScorecard.Match.Toss.winner <> Nothing AndAlso liveScorecard.Match.Toss.winner <> "" Then
                         tblRight_Line01.Text = liveScorecard.Match.Toss.winner & " won the toss and "
-                        tblRight_Line02a.Text = "elected to " & IIf(liveScorecard.Match.Toss.ToString.ToLower = "batting", "Bat", "Bowl") & " first"
+                        tblRight_Line02a.Text = "elected to " & IIf(liveScorecard.Match.Toss.decision.ToLower = "batting", "Bat", "Bowl") & " first"
                         tblRight_Line02b.Text = ""
                         tblRight_Line03.Text = ""
                     Else
@@ -1065,7 +1065,7 @@ Public Class mainScore
         End If
 
         ' This shows again the main window that the first update hid.
-        Dim win As Window = App.Current.MainWindow
+        Dim win As Window = Application.Current.MainWindow
         win.WindowState = WindowState.Normal
         common.LoadingScore(False)
         win.Show()
