@@ -45,6 +45,24 @@ Public Class InternGeneralTests
 
 End Class
 
+<Collection("Site")>
+Public Class InternGeneralHeaderTests
+
+    Private ReadOnly Site As SiteServer
+
+    Public Sub New(ByVal site As SiteServer)
+        Me.Site = site
+    End Sub
+
+    <Fact>
+    Public Sub GetHeader_GivesTheHeadersOfAServedFile_AndThrowsForAMissingOne()
+        Dim served As New IO.FileInfo(IO.Path.Combine(SiteServer.Root, "stubs", "site", "www", "matches.html"))
+        Assert.Equal(served.Length.ToString, InternGeneral.GetHeader(Site.Url & "/matches.html")("content-length"))
+        Assert.Throws(Of Net.WebException)(Function() InternGeneral.GetHeader(Site.Url & "/no_such_file.xml"))
+    End Sub
+
+End Class
+
 Public Class InternSystemTests
 
     Private Const NDP As String = "SOFTWARE\Microsoft\NET Framework Setup\NDP"
@@ -69,6 +87,22 @@ Public Class InternSystemTests
             Assert.Null(InternSystem.DetectDotNet())
             Assert.Null(InternSystem.DetectDotNetString())
         End If
+    End Sub
+
+    <Fact>
+    Public Sub GetOSBit_IsThePointerSizeOfTheProcess()
+        Assert.Equal(If(Environment.Is64BitProcess, InternSystem.enumOSBit.Bit64, InternSystem.enumOSBit.Bit32), InternSystem.GetOSBit())
+    End Sub
+
+    ''' <summary>
+    ''' WMI is Windows' own: elsewhere GetOSDetails answers "" from its own catch and GetCPUID
+    ''' passes the failure on.
+    ''' </summary>
+    <Fact>
+    Public Sub WmiCalls_WhereWmiFails()
+        If Type.GetType("Mono.Runtime") Is Nothing Then Return
+        Assert.Equal("", InternSystem.GetOSDetails())
+        Assert.ThrowsAny(Of Exception)(Function() InternSystem.GetCPUID())
     End Sub
 
 End Class
