@@ -168,8 +168,8 @@ Namespace Global.Scorecard.Cricket
                 item.WhomToWho = ElementText(ball, "whomtowho")
                 item.Runs = Val(ElementText(ball, "runs"))
                 item.OutType = ElementText(ball, "outtype")
-                item.Extras = ParseEvent(Of Commentary.enum_Extras)(ElementText(ball, "extras"))
-                item.Event = ParseEvent(Of Commentary.enum_Event)(ElementText(ball, "event"))
+                item.Extras = ParseEnum(Of Commentary.enum_Extras)(ElementText(ball, "extras"))
+                item.Event = ParseEnum(Of Commentary.enum_Event)(ElementText(ball, "event"))
                 item.Comments = ElementText(ball, "comments")
                 details.Commentary.Insert(0, item)
             Next
@@ -279,7 +279,7 @@ Namespace Global.Scorecard.Cricket
         ''' The member named by text, with or without its leading underscore ("out" is _Out);
         ''' the first member (_None) for a blank or unknown text.
         ''' </summary>
-        Private Shared Function ParseEvent(Of T As Structure)(ByVal text As String) As T
+        Private Shared Function ParseEnum(Of T As Structure)(ByVal text As String) As T
             Dim value As T
             If Not IsNumeric(text) AndAlso ([Enum].TryParse(text, True, value) OrElse [Enum].TryParse("_" & text, True, value)) Then Return value
             Return Nothing
