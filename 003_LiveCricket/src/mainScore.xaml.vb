@@ -36,7 +36,7 @@ Public Class mainScore
             ' A stored position of 0 is treated as unset, so the first run places the window at
             ' the bottom of the working area. The position is kept as a percentage of screen
             ' height so it can be applied on any screen size.
-            Dim perc As Single = ConvertScreenHeightValToPercent(My.Computer.Screen.WorkingArea.Height - Me.Height)
+            Dim perc As Single = ConvertScreenHeightValToPercent(My.Computer.Screen.WorkingArea.Height - Me.MinHeight)
 
             Me.Top = ConvertPercentToScreenHeightVal(perc)
             common.AppCFG.TickerTopPosition = perc
@@ -455,6 +455,8 @@ Public Class mainScore
             ' This is independent of the branch above. Any error carrying a log text raises this
             ' dialog as well.
             If errorLog <> "" Then
+                _strRM = errorLog
+                If trmLiveCommentary IsNot Nothing Then trmLiveCommentary.Interval = 300000
                 guiMessage.guiMessageBox.Show("Unknown Error", "There is an unknown error while updating Score Ticker." & vbNewLine & vbNewLine & "Please report this error to the author's website." & vbNewLine & vbNewLine & "PS: Next automatic Score Ticker update will be after 5 mins, so please be patient.", "LiveCricket", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK)
             End If
         End If
