@@ -17,20 +17,21 @@ Module Update
             Console.TreatControlCAsInput = True
             Console.Title = "LiveCricket update progress : 0%"
 
+            Dim args() As String = Environment.GetCommandLineArgs()
+            If args.Length <= 1 Then Exit Sub
+
             Dim liveClients = Process.GetProcessesByName("LiveCricket")
-            If liveClients.Length > 0 Then
-                'killing livecricket application.
-                liveClients(0).Kill()
-            End If
+            For Each liveClient As Process In liveClients
+                'killing every livecricket application, and waiting till its files are free.
+                liveClient.Kill()
+                liveClient.WaitForExit()
+            Next
 
             Dim mainExe As String = My.Application.Info.DirectoryPath + "\LiveCricket.exe"
             Dim installPath As String = My.Application.Info.DirectoryPath + "\"
             Dim updateFile As String = ""
 
             Dim executeList As New List(Of String)
-
-            Dim args() As String = Environment.GetCommandLineArgs()
-            If args.Length <= 1 Then Exit Sub
 
             For Each arg As String In args
                 If arg.ToLower.StartsWith("url") Then
@@ -52,9 +53,9 @@ Module Update
             If My.Computer.FileSystem.FileExists(updateFile) Then My.Computer.FileSystem.DeleteFile(updateFile)
 
             Dim headers As System.Net.WebHeaderCollection = GetHeader(url)
-            Dim fs As New FileStream(updateFile, FileMode.CreateNew)
-            DownloadUpdate(url, CInt(headers.Item("content-length")), fs)
-            fs.Close()
+            Using fs As New FileStream(updateFile, FileMode.CreateNew)
+                DownloadUpdate(url, CInt(headers.Item("content-length")), fs)
+            End Using
 
             unzip(updateFile, installPath, True)
 
@@ -82,58 +83,64 @@ Module Update
         Dim zipInput As ZipInputStream
         Dim item As ZipEntry
         zipInput = New ZipInputStream(File.OpenRead(filename))
-        zipInput.Password = password
-        item = zipInput.GetNextEntry
+        Try
+            zipInput.Password = password
+            item = zipInput.GetNextEntry
 
-        Do While Not (item Is Nothing)
-            If item.Name.LastIndexOf("/") <> item.Name.Length - 1 Then
+            Do While Not (item Is Nothing)
+                If item.Name.LastIndexOf("/") <> item.Name.Length - 1 Then
 
-                Dim entryFile As String = EntryPath(targetdir, item.Name)
+                    Dim entryFile As String = EntryPath(targetdir, item.Name)
 
-                If item.Name.IndexOf("/") > 0 AndAlso Not Directory.Exists(Path.GetDirectoryName(entryFile)) Then
-                    Directory.CreateDirectory(Path.GetDirectoryName(entryFile))
-                End If
-
-                Dim readBuffer As Byte() = New Byte(2048) {}
-                Dim count As Integer = -1
-
-                Dim zipstream As FileStream
-                If overwrite Then
-
-                    If item.Name = "lc.update.exe" Then
-                        zipstream = New FileStream(Path.Combine(targetdir, "lc.update_new.exe"), FileMode.Create)
-                    Else
-                        zipstream = New FileStream(entryFile, FileMode.Create)
+                    If item.Name.IndexOf("/") > 0 AndAlso Not Directory.Exists(Path.GetDirectoryName(entryFile)) Then
+                        Directory.CreateDirectory(Path.GetDirectoryName(entryFile))
                     End If
 
+                    Dim readBuffer As Byte() = New Byte(2048) {}
+                    Dim count As Integer = -1
+
+                    Dim zipstream As FileStream
+                    If overwrite Then
+
+                        If item.Name = "lc.update.exe" Then
+                            zipstream = New FileStream(Path.Combine(targetdir, "lc.update_new.exe"), FileMode.Create)
+                        Else
+                            zipstream = New FileStream(entryFile, FileMode.Create)
+                        End If
+
+                    Else
+
+                        If item.Name = "lc.update.exe" Then
+                            zipstream = New FileStream(Path.Combine(targetdir, "lc.update_new.exe"), FileMode.CreateNew)
+                        Else
+                            zipstream = New FileStream(entryFile, FileMode.CreateNew)
+                        End If
+
+                    End If
+
+                    Try
+                        Do
+                            count = zipInput.Read(readBuffer, 0, readBuffer.Length)
+                            If count > 0 Then
+                                zipstream.Write(readBuffer, 0, count)
+                            Else : Exit Do
+                            End If
+                        Loop
+
+                        zipstream.Flush()
+                    Finally
+                        zipstream.Close()
+                    End Try
+                    item = zipInput.GetNextEntry
                 Else
-
-                    If item.Name = "lc.update.exe" Then
-                        zipstream = New FileStream(Path.Combine(targetdir, "lc.update_new.exe"), FileMode.CreateNew)
-                    Else
-                        zipstream = New FileStream(entryFile, FileMode.CreateNew)
-                    End If
-
+                    Directory.CreateDirectory(EntryPath(targetdir, item.Name))
+                    item = zipInput.GetNextEntry
                 End If
 
-                Do
-                    count = zipInput.Read(readBuffer, 0, readBuffer.Length)
-                    If count > 0 Then
-                        zipstream.Write(readBuffer, 0, count)
-                    Else : Exit Do
-                    End If
-                Loop
-
-                zipstream.Flush()
-                zipstream.Close()
-                item = zipInput.GetNextEntry
-            Else
-                Directory.CreateDirectory(EntryPath(targetdir, item.Name))
-                item = zipInput.GetNextEntry
-            End If
-
-        Loop
-        zipInput.Close()
+            Loop
+        Finally
+            zipInput.Close()
+        End Try
         zipInput = Nothing
     End Sub
 
@@ -209,7 +216,7 @@ Module Update
                         state.downloaded = state_downloaded
 
                     End If
-                    Console.Title = "LiveCricket update progress : " & CInt(Math.Min(100, ((state.downloaded / state.size) * 100))) & "%"
+                    If Not isIndeterminateProgress Then Console.Title = "LiveCricket update progress : " & CInt(Math.Min(100, ((state.downloaded / state.size) * 100))) & "%"
                     Console.Write(".")
 
                 Loop While downloaded <> 0
@@ -251,7 +258,7 @@ Module Update
                 Throw New WebException()
             End If
         Finally
-            request.Abort()
+            If request IsNot Nothing Then request.Abort()
             request = Nothing
         End Try
 
