@@ -54,6 +54,7 @@ Public Class AppConfigTests
 
     <Fact>
     Public Sub DBase_Rules()
+        Assert.True(DBase.CreateDB(Sandbox.DBFile, DBDec.dbConnString2))
         AppConfig.CreateSettings()
         Assert.False(DBase.ExecuteQuery("UPDATE appconfig SET UserProfileName = @p0 WHERE UserProfileEmail = @p1", "x", "nobody"))
         Assert.Null(DBase.DatasetFromDB("  "))

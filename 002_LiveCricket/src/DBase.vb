@@ -161,7 +161,7 @@ Public Class DBase
     ''' </summary>
     ''' <param name="path">Physical path to the sqlite db file.</param>
     ''' <param name="dbConnString">Password for the db, required if you wish to have a encrypted db.</param>
-    ''' <returns></returns>
+    ''' <returns>True once the file and its tables are made; a failure throws.</returns>
     ''' <remarks></remarks>
     Public Shared Function CreateDB(ByVal path As String, ByVal dbConnString As String) As Boolean
         Try
@@ -203,11 +203,12 @@ Public Class DBase
             cmd.CommandText = tableScript
             Dim result As Integer = cmd.ExecuteNonQuery()
             dbConn.Close()
+            Return True
 
         Catch ex As Exception
-            ' Any failure, including a Nothing password, ends here without the original exception
+            ' Any failure, including a Nothing password, ends here with the original exception
             ' attached.
-            Throw New Exception("Failed to create database. Error:")
+            Throw New Exception("Failed to create database. Error: " & ex.Message, ex)
         End Try
 
     End Function
