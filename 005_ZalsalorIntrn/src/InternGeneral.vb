@@ -55,7 +55,7 @@ Public Class InternGeneral
 
             If ex.Status = WebExceptionStatus.NameResolutionFailure Then
                 Throw New WebException("URL '" & url & "' inserita non risulta un indirizzo valido oppure potrebbero esserci problemi di rete. Assicurarsi di aver inserito un indirizzo corretto e controllare la propria connessione di rete.")
-            ElseIf ex.Message = "There was an error downloading the remote file. The error description was : 'Unable to connect to the remote server'." Then
+            ElseIf ex.Status = WebExceptionStatus.ConnectFailure Then
                 Throw New WebException("Impossibile raggiungere il server per verificare le nuove versioni disponibili." & Environment.NewLine & "Aggiornare la lista dei server autorizzati (menu 'Strumenti'), controllare la propria connessione di rete o contattare l'amministratore del sistema.")
             Else
                 ' Every other WebException is replaced by one carrying no message or inner
@@ -109,18 +109,23 @@ Public Class InternGeneral
 
     ''' <summary>
     ''' Letters, digits and ~-_.!*'() are copied unchanged. Every other character becomes its UTF-8
-    ''' bytes as uppercase %XX, so a space gives %20 and "é" gives %C3%A9.
+    ''' bytes as uppercase %XX, so a space gives %20 and "é" gives %C3%A9. A character beyond the
+    ''' basic plane is encoded from both halves of its surrogate pair, as its four bytes.
     ''' </summary>
     Public Shared Function UrlEncode(ByVal value As String) As String
         Dim builder As StringBuilder = New StringBuilder()
         Dim str As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789~-_.!*'()"
         Dim c As Char
+        Dim high As String = ""
 
         For Each c In value
             If str.IndexOf(c) <> -1 Then
                 builder.Append(c)
+            ElseIf Char.IsHighSurrogate(c) Then
+                high = c
             Else
-                Dim bytes As Byte() = Encoding.UTF8.GetBytes(c.ToString)
+                Dim bytes As Byte() = Encoding.UTF8.GetBytes(high & c)
+                high = ""
                 For Each var As Byte In bytes
                     builder.AppendFormat("%{0:X2}", var)
                 Next

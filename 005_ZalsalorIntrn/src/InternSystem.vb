@@ -17,15 +17,17 @@ Public Class InternSystem
         Dim Release As Dictionary(Of String, String) = Nothing
         Try
             Release = New Dictionary(Of String, String)
-            Dim ndpKey As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE").OpenSubKey("Microsoft").OpenSubKey("NET Framework Setup").OpenSubKey("NDP")
-            For Each kName As String In ndpKey.GetSubKeyNames
-                Dim kSub As Microsoft.Win32.RegistryKey = ndpKey.OpenSubKey(kName)
-                If ndpKey.OpenSubKey(kName).GetValue("Install") IsNot Nothing Then
-                    Release.Add(kName, ndpKey.OpenSubKey(kName).GetValue("Install").ToString)
-                Else
-                    Release.Add(kName, kName)
-                End If
-            Next
+            Using ndpKey As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP")
+                For Each kName As String In ndpKey.GetSubKeyNames
+                    Using kSub As Microsoft.Win32.RegistryKey = ndpKey.OpenSubKey(kName)
+                        If kSub.GetValue("Install") IsNot Nothing Then
+                            Release.Add(kName, kSub.GetValue("Install").ToString)
+                        Else
+                            Release.Add(kName, kName)
+                        End If
+                    End Using
+                Next
+            End Using
             Return Release
         Catch ex As Exception
             Return Nothing
@@ -39,15 +41,17 @@ Public Class InternSystem
     Public Shared Function DetectDotNetString() As String
         Try
             Dim Release As Dictionary(Of String, String) = New Dictionary(Of String, String)
-            Dim ndpKey As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE").OpenSubKey("Microsoft").OpenSubKey("NET Framework Setup").OpenSubKey("NDP")
-            For Each kName As String In ndpKey.GetSubKeyNames
-                Dim kSub As Microsoft.Win32.RegistryKey = ndpKey.OpenSubKey(kName)
-                If ndpKey.OpenSubKey(kName).GetValue("Install") IsNot Nothing Then
-                    Release.Add(kName, ndpKey.OpenSubKey(kName).GetValue("Install").ToString)
-                Else
-                    Release.Add(kName, kName)
-                End If
-            Next
+            Using ndpKey As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP")
+                For Each kName As String In ndpKey.GetSubKeyNames
+                    Using kSub As Microsoft.Win32.RegistryKey = ndpKey.OpenSubKey(kName)
+                        If kSub.GetValue("Install") IsNot Nothing Then
+                            Release.Add(kName, kSub.GetValue("Install").ToString)
+                        Else
+                            Release.Add(kName, kName)
+                        End If
+                    End Using
+                Next
+            End Using
 
             Dim returnString As String = ""
             For Each k In Release.Keys
