@@ -102,9 +102,8 @@ Class dialogScorecard
 
     ''' <summary>
     ''' Rebuilds the whole display from liveScorecardFeed for the innings held in inningsClicked.
-    ''' Every step runs inside one Try whose Catch swallows errors, so an exception stops the
-    ''' rebuild where it happened. On the first run the loading overlay then stays up, because it is
-    ''' only hidden at the very end.
+    ''' Every step runs inside one Try, so an exception stops the rebuild where it happened. The
+    ''' loading overlay, only hidden at the very end, then shows the error in front of the card.
     ''' </summary>
     Private Sub ProcessScorecard()
 
@@ -217,8 +216,10 @@ Class dialogScorecard
             expBatting.Header = "Batting : " & innNo.BattingTeamName
 
             ' Clearing the children drops the previous refresh's cells, header included. That is
-            ' why the header border and titles are recreated below every time.
+            ' why the header border and titles are recreated below every time. The rows added for
+            ' the previous refresh's batsmen go too, leaving the header row of the XAML.
             grdBatting.Children.Clear()
+            grdBatting.RowDefinitions.RemoveRange(1, grdBatting.RowDefinitions.Count - 1)
 
             '//Add Background Grid
             Dim bdrHeading As New Border()
@@ -344,7 +345,7 @@ Class dialogScorecard
                         End If
 
                     Case "lbw"
-                        tempTexBlkBatStatus.Text = "lbw " & batsman.bowler
+                        tempTexBlkBatStatus.Text = "lbw b " & batsman.bowler
 
                     Case "stumped"
                         tempTexBlkBatStatus.Text = "st " & batsman.fielder & " b " & batsman.bowler
@@ -418,9 +419,9 @@ Class dialogScorecard
                 '//Add Batting Column Header : strike rate
                 Dim tempTexBlkBatSR As New TextBlock
                 ' Strike rate is runs per 100 balls, rounded to two places: 45 runs off 30 balls
-                ' gives 150, and 7 off 9 gives 77.78. With 0 runs off 0 balls the division yields
-                ' NaN, which this shows as 0 instead.
-                tempTexBlkBatSR.Text = IIf(Double.IsNaN(Math.Round((batsman.runs / batsman.balls) * 100, 2)), 0, Math.Round((batsman.runs / batsman.balls) * 100, 2))
+                ' gives 150, and 7 off 9 gives 77.78. With 0 runs off 0 balls, or empty values read
+                ' as 0, the division yields NaN, which this shows as 0 instead.
+                tempTexBlkBatSR.Text = IIf(Double.IsNaN(Math.Round((Val(batsman.runs) / Val(batsman.balls)) * 100, 2)), 0, Math.Round((Val(batsman.runs) / Val(batsman.balls)) * 100, 2))
                 tempTexBlkBatSR.VerticalAlignment = VerticalAlignment.Center
                 tempTexBlkBatSR.HorizontalAlignment = HorizontalAlignment.Right
                 tempTexBlkBatSR.Margin = New Thickness(3, 3, 5, 0)
@@ -490,8 +491,8 @@ Class dialogScorecard
 
             Dim tempTexBlkBatRR As New TextBlock
             ' Run rate is total runs divided by total overs, rounded to two places: 150 off 20
-            ' overs gives 7.5.
-            tempTexBlkBatRR.Text = "RR: " & Math.Round(innNo.totalruns / innNo.totalovers, 2)
+            ' overs gives 7.5, and 100 off 12.3 overs (12.5) gives 8.
+            tempTexBlkBatRR.Text = "RR: " & Math.Round(innNo.totalruns / OversAsNumber(innNo.totalovers), 2)
             tempTexBlkBatRR.HorizontalAlignment = HorizontalAlignment.Right
             tempTexBlkBatRR.Margin = New Thickness(5, 10, 5, 5)
             tempTexBlkBatRR.FontFamily = contentFontFamily
@@ -735,8 +736,8 @@ Class dialogScorecard
 
                 Dim tempTexBlkBowER As New TextBlock
                 ' Economy is runs conceded divided by overs, rounded to one place: 30 runs off 4
-                ' overs gives 7.5. The overs figure is divided as the decimal it reads as.
-                tempTexBlkBowER.Text = Math.Round(bowler.runsoff / bowler.overs, 1)
+                ' overs gives 7.5, and 22 off 3.4 overs (3 overs and 4 balls) gives 6.
+                tempTexBlkBowER.Text = Math.Round(bowler.runsoff / OversAsNumber(bowler.overs), 1)
                 tempTexBlkBowER.VerticalAlignment = VerticalAlignment.Center
                 tempTexBlkBowER.HorizontalAlignment = HorizontalAlignment.Right
                 tempTexBlkBowER.Margin = New Thickness(5, 3, 5, 0)
@@ -770,8 +771,18 @@ Class dialogScorecard
             grdLoading.Visibility = Windows.Visibility.Collapsed
 
         Catch ex As Exception
+            ' The overlay covers what was half built and tells why, until a later rebuild succeeds.
+            tblLoading.Text = "Unable to show the scorecard." & vbCrLf & ex.Message
+            grdLoading.Visibility = Windows.Visibility.Visible
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Overs as the feed writes them, "3.4" being 3 overs and 4 balls, as a number of overs (3.67).
+    ''' </summary>
+    Private Function OversAsNumber(ByVal overs As String) As Double
+        Return Fix(Val(overs)) + (Val(overs) - Fix(Val(overs))) * 10 / 6
+    End Function
 
     Private Sub tblExit_MouseDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs)
         Me.Close()

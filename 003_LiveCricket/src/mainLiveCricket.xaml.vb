@@ -147,6 +147,8 @@ Partial Public Class mainLiveCricket
             End If
         Catch ex As Exception
             System.Diagnostics.Debug.Print(ex.ToString)
+            If dialogLoading IsNot Nothing Then dialogLoading.Close()
+            guiMessageBox.Show(Me, "Failed to load LiveCricket!", ex.Message, "LiveCricket", MessageBoxButton.OK, System.Windows.MessageBoxImage.Error, MessageBoxResult.OK)
         End Try
     End Sub
 
@@ -176,7 +178,7 @@ Partial Public Class mainLiveCricket
 
     Private Sub lstMatches_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles lstMatches.KeyDown
         If e.Key = Key.Enter Then
-            ShowScoreTicker()
+            ShowScoreTicker(True)
         End If
     End Sub
 
@@ -216,7 +218,7 @@ Partial Public Class mainLiveCricket
     End Sub
 
     Private WithEvents dialogScoreTicker As mainScore
-    Private Sub ShowScoreTicker()
+    Private Sub ShowScoreTicker(Optional ByVal byKeyboard As Boolean = False)
         If lstMatches.SelectedItem IsNot Nothing Then
             Dim dvrowMatch As DataRowView = lstMatches.SelectedItem
             tblLoading.Text = "Please wait while loading..."
@@ -224,7 +226,7 @@ Partial Public Class mainLiveCricket
                 guiMessageBox.Show(Me, dvrowMatch("matchTitle"), "The Match " & dvrowMatch("matchTitle") & " has not started yet. Please wait for sometime and try back again.", "LiveCricket", MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation, MessageBoxResult.OK)
             Else
                 Dim itm As ListBoxItem = CType(lstMatches.ItemContainerGenerator.ContainerFromItem(lstMatches.SelectedItem), ListBoxItem)
-                If itm.IsMouseOver Then
+                If byKeyboard OrElse itm.IsMouseOver Then
                     dialogScoreTicker = New mainScore
                     dialogScoreTicker.comcon = dvrowMatch("matchScorecardURL").ToString
                     dialogScoreTicker.Show()
@@ -312,7 +314,7 @@ Partial Public Class mainLiveCricket
                     If node.Attributes("access").InnerText.ToLower = "private" Then
                         boolPrivate = True
                     End If
-                    updatePublicURL = node.InnerText.Trim.ToLower
+                    updatePublicURL = node.InnerText.Trim
                 End If
                 If node.Name.ToLower = "update" AndAlso node.Attributes("ver").InnerText = My.Application.Info.Version.ToString Then
                     If node.Attributes("access").InnerText.ToLower = "private" Then
@@ -340,7 +342,7 @@ Partial Public Class mainLiveCricket
                     UpdatedVersion = New Version(node.InnerText.Trim)
                 End If
                 If node.Name.ToLower = "download" Then
-                    UpdateDownloadURL = node.InnerText.Trim.ToLower
+                    UpdateDownloadURL = node.InnerText.Trim
                 End If
                 If node.Name.ToLower = "changelog" Then
                     ChangeLog = node.InnerText.Trim

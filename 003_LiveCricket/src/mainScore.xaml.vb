@@ -163,8 +163,8 @@ Public Class mainScore
                 currBallCommentry = liveScorecard.Commentary(0)
                 If currBallCommentry.Comments.Contains(",") Then
                     ' When the text after the first comma of the latest entry starts with "out",
-                    ' the previous entry is used instead.
-                    If currBallCommentry.Comments.Split(",")(1).Trim.StartsWith("out") Then
+                    ' the previous entry, where there is one, is used instead.
+                    If liveScorecard.Commentary.Count > 1 AndAlso currBallCommentry.Comments.Split(",")(1).Trim.StartsWith("out") Then
                         currBallCommentry = liveScorecard.Commentary(1)
                     End If
                 End If
@@ -1174,10 +1174,10 @@ Public Class mainScore
     Private Function WndProc(ByVal hwnd As IntPtr, ByVal msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr, ByRef handled As Boolean) As IntPtr
         Select Case msg
             Case WM_MOUSEWHEEL
-                ' The high word of wParam is the signed wheel delta, one notch being 120. The
-                ' arithmetic shift keeps the sign, so a wheel turned away from the user is
-                ' positive and moves the window up.
-                Dim HIWORD As Int16 = Fix(wParam.ToInt32 >> 16)
+                ' The high word of wParam's low 32 bits is the signed wheel delta, one notch being
+                ' 120; a 64-bit wParam may hold more than an Int32. The arithmetic shift keeps the
+                ' sign, so a wheel turned away from the user is positive and moves the window up.
+                Dim HIWORD As Int16 = Fix(wParam.ToInt64 << 32 >> 48)
                 Dim topTarget, bottomTarget As Double
                 topTarget = 20
                 bottomTarget = My.Computer.Screen.WorkingArea.Height - Me.Height
