@@ -13,7 +13,7 @@ Public Class UpdaterTests
     Private ReadOnly Served As String = IO.Path.Combine(Work, "served")
 
     Public Sub New()
-        Dim built As String = IO.Path.Combine(SiteServer.Root, "001_LiveCricket", "src", "bin", IO.Path.GetFileName(AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar)))
+        Dim built As String = IO.Path.Combine(SiteServer.Root, "lc.update", "bin", IO.Path.GetFileName(AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar)))
         IO.Directory.CreateDirectory(Install)
         IO.Directory.CreateDirectory(Served)
         For Each file As String In IO.Directory.GetFiles(built)
