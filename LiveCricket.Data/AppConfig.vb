@@ -61,7 +61,7 @@ Public Class AppConfig
     ''' those defaults. Throws when either fails.
     ''' </summary>
     Public Shared Function CreateSettings() As Config
-        DBase.CreateDB(DBPath(), DBDec.dbConnString2)
+        DBase.CreateDB(DBPath(), DBDec.dbPassword)
 
         Dim cfg As New Config
         cfg.UpdateFreqType = DBDec.enumUpdateDurationType.Automatic

@@ -278,15 +278,15 @@ Public Class DBDec
     Public Shared dbName As String = "livecricket.db"
     ''' <summary>
     ''' Holds the password alone, without the connection-string keys that dbConnString wraps around
-    ''' it.
+    ''' it. Like dbName, it must stay above dbConnString.
     ''' </summary>
-    Public Shared dbConnString2 As String = "YOUR_DB_PASSWORD"
+    Public Shared dbPassword As String = "YOUR_DB_PASSWORD"
     ''' <summary>
     ''' Built once during type initialisation, so the first use of any DBDec shared member calls
     ''' ConfigDBPath and may create the folder. The result is ApplicationData\bolt\livecricket.db in
     ''' SQLite 3 format.
     ''' </summary>
-    Public Shared dbConnString As String = "Data Source = " + ConfigDBPath() + "\" + dbName + ";Version=3;Password=YOUR_DB_PASSWORD;"
+    Public Shared dbConnString As String = "Data Source = " + ConfigDBPath() + "\" + dbName + ";Version=3;Password=" + dbPassword + ";"
 
     ''' <summary>
     ''' Returns the folder under the user's application data that holds the DB, creating it if needed.

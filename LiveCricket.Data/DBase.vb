@@ -58,10 +58,10 @@ Public Class DBase
         Try
             If sql.Trim() <> "" Then
 
-                Dim bool As Boolean = OpenDBConnection() 'opens the ddb
+                OpenDBConnection() 'opens the ddb
                 Dim da As New System.Data.SQLite.SQLiteDataAdapter(sql, dbConn)
                 Dim ds As New DataSet
-                Dim x As Integer = da.Fill(ds)
+                da.Fill(ds)
                 Return ds
 
             Else
@@ -89,7 +89,7 @@ Public Class DBase
         Try
             If sql.Trim() <> "" Then
 
-                Dim bool As Boolean = OpenDBConnection()
+                OpenDBConnection()
                 cmd = dbConn.CreateCommand()
                 cmd.CommandText = sql
                 ' The values fill the parameters @p0, @p1 … of the sql in turn.
@@ -131,12 +131,11 @@ Public Class DBase
 
             If sql.Trim() <> "" Then
 
-                Dim bool As Boolean = OpenDBConnection()
+                OpenDBConnection()
                 cmd = dbConn.CreateCommand()
                 cmd.CommandText = sql
 
-                Dim RecordsAffected As Integer = CInt(cmd.ExecuteScalar())
-                Return RecordsAffected
+                Return CInt(cmd.ExecuteScalar())
 
             Else
                 Return 0
@@ -149,7 +148,7 @@ Public Class DBase
             If cmd IsNot Nothing Then
                 cmd.Dispose()
             End If
-            Dim bool As Boolean = CloseDBConnection()
+            CloseDBConnection()
         End Try
 
 
@@ -160,10 +159,10 @@ Public Class DBase
     ''' This function creates the initial DB 
     ''' </summary>
     ''' <param name="path">Physical path to the sqlite db file.</param>
-    ''' <param name="dbConnString">Password for the db, required if you wish to have a encrypted db.</param>
+    ''' <param name="password">Password for the db, required if you wish to have a encrypted db.</param>
     ''' <returns>True once the file and its tables are made; a failure throws.</returns>
     ''' <remarks></remarks>
-    Public Shared Function CreateDB(ByVal path As String, ByVal dbConnString As String) As Boolean
+    Public Shared Function CreateDB(ByVal path As String, ByVal password As String) As Boolean
         Try
 
             ' A local connection, separate from the shared dbConn, which stays untouched.
@@ -172,10 +171,10 @@ Public Class DBase
 
             dbConn = New System.Data.SQLite.SQLiteConnection("Data Source = " & path & ";")
 
-            If dbConnString.Trim() <> "" Then
+            If password.Trim() <> "" Then
                 ' The password is set before Open so the new file is encrypted from its first
                 ' write; a blank password leaves it unencrypted.
-                dbConn.SetPassword(dbConnString)
+                dbConn.SetPassword(password)
             End If
 
 
@@ -201,7 +200,7 @@ Public Class DBase
             ' One command carries all four CREATE statements, which System.Data.SQLite runs in
             ' turn.
             cmd.CommandText = tableScript
-            Dim result As Integer = cmd.ExecuteNonQuery()
+            cmd.ExecuteNonQuery()
             dbConn.Close()
             Return True
 

@@ -54,7 +54,7 @@ Public Class AppConfigTests
 
     <Fact>
     Public Sub DBase_Rules()
-        Assert.True(DBase.CreateDB(Sandbox.DBFile, DBDec.dbConnString2))
+        Assert.True(DBase.CreateDB(Sandbox.DBFile, DBDec.dbPassword))
         AppConfig.CreateSettings()
         Assert.False(DBase.ExecuteQuery("UPDATE appconfig SET UserProfileName = @p0 WHERE UserProfileEmail = @p1", "x", "nobody"))
         Assert.Null(DBase.DatasetFromDB("  "))

@@ -20,7 +20,7 @@ Friend Module Sandbox
     ''' Kept apart from Enter, so that DBDec is first touched after the environment is set.
     ''' </summary>
     Private Sub PointDatabase()
-        DBDec.dbConnString = "Data Source = " & DBFile & ";Version=3;Password=" & DBDec.dbConnString2 & ";"
+        DBDec.dbConnString = "Data Source = " & DBFile & ";Version=3;Password=" & DBDec.dbPassword & ";"
     End Sub
 
 End Module
