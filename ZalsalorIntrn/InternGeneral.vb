@@ -100,7 +100,6 @@ Public Class InternGeneral
     ''' Base64 text, 24 characters for the 16-byte hash, not hex.
     ''' </summary>
     Public Shared Function GenerateMD5(ByVal str As String) As String
-        Dim uEncode As New UnicodeEncoding()
         Dim bytSource As Byte() = Encoding.Unicode.GetBytes(str)
         Dim Md5 As New MD5CryptoServiceProvider()
         Dim bytHash As Byte() = Md5.ComputeHash(bytSource)

@@ -85,7 +85,7 @@ Public Class InternSystem
         Try
 
             Dim objMO As ManagementObject
-            Dim objMOS As ManagementObjectSearcher = New System.Management.ManagementObjectSearcher
+            Dim objMOS As ManagementObjectSearcher
 
             Dim strDescription As String = ""
             Dim strManufacturer As String = ""
@@ -120,11 +120,10 @@ Public Class InternSystem
         Dim ret As String = ""
         Try
             Dim searchResults As ManagementObjectCollection = Nothing
-            Dim owmiSCDS As ManagementObjectSearcher = New ManagementObjectSearcher
-            owmiSCDS = New ManagementObjectSearcher("SELECT ProcessorID FROM Win32_Processor")
-            searchResults = owmiSCDS.Get
-            For Each alway As ManagementObject In searchResults
-                ret = ret & System.Environment.NewLine & alway("ProcessorID").ToString & System.Environment.NewLine
+            Dim searcher As ManagementObjectSearcher = New ManagementObjectSearcher("SELECT ProcessorID FROM Win32_Processor")
+            searchResults = searcher.Get
+            For Each processor As ManagementObject In searchResults
+                ret = ret & System.Environment.NewLine & processor("ProcessorID").ToString & System.Environment.NewLine
             Next
             Return ret
         Catch ex As Exception
