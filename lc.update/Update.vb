@@ -62,16 +62,16 @@ Module Update
             If My.Computer.FileSystem.DirectoryExists(cacheDir + "tmp.update") Then My.Computer.FileSystem.DeleteDirectory(cacheDir + "tmp.update", FileIO.DeleteDirectoryOption.DeleteAllContents)
 
             If executeList.Count > 0 Then
-                For Each tmpAppp As String In executeList
-                    Process.Start(tmpAppp)
+                For Each executeFile As String In executeList
+                    Process.Start(executeFile)
                 Next
             End If
 
             'starting livecricket application after updates has been applied
-            Dim mainAppp As New Process
-            mainAppp.StartInfo.FileName = mainExe
-            mainAppp.StartInfo.Arguments = "CallUpdate:1"
-            mainAppp.Start()
+            Dim mainApp As New Process
+            mainApp.StartInfo.FileName = mainExe
+            mainApp.StartInfo.Arguments = "CallUpdate:1"
+            mainApp.Start()
 
         Catch ex As Exception
             MessageBox.Show("Please restart the application.", "LiveCricket", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -154,8 +154,8 @@ Module Update
         Return fullPath
     End Function
 
-    Private Sub DownloadUpdate(ByVal rssURL As String, ByVal maxProgress As Integer, ByVal fs As FileStream)
-        Dim updateRequest As HttpWebRequest = WebRequest.Create(rssURL)
+    Private Sub DownloadUpdate(ByVal updateURL As String, ByVal maxProgress As Integer, ByVal fs As FileStream)
+        Dim updateRequest As HttpWebRequest = WebRequest.Create(updateURL)
         updateRequest.KeepAlive = False
         Using updateResponse As HttpWebResponse = updateRequest.GetResponse()
 
