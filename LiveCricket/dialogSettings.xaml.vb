@@ -271,9 +271,6 @@ Partial Public Class dialogSettings
 #Region " Numeric Filter "
 
     Private Sub txtUpdateFrequencySeconds_PreviewKeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs)
-        Dim converter As New KeyConverter
-        Dim keyvalue As String = converter.ConvertToString(e.Key)
-
         ' Navigation keys and keypad digits are allowed, and every other key is blocked.
         If e.Key = Key.Left Or e.Key = Key.Right Or e.Key = Key.Delete Or e.Key = Key.Enter Or e.Key = Key.Back Or e.Key = Key.Tab Or e.Key = Key.NumPad0 Or e.Key = Key.NumPad1 Or e.Key = Key.NumPad2 Or e.Key = Key.NumPad3 Or e.Key = Key.NumPad4 Or e.Key = Key.NumPad5 Or e.Key = Key.NumPad6 Or e.Key = Key.NumPad7 Or e.Key = Key.NumPad8 Or e.Key = Key.NumPad9 Then
             e.Handled = False

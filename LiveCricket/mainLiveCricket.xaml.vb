@@ -228,7 +228,7 @@ Partial Public Class mainLiveCricket
                 Dim itm As ListBoxItem = CType(lstMatches.ItemContainerGenerator.ContainerFromItem(lstMatches.SelectedItem), ListBoxItem)
                 If byKeyboard OrElse itm.IsMouseOver Then
                     dialogScoreTicker = New mainScore
-                    dialogScoreTicker.comcon = dvrowMatch("matchScorecardURL").ToString
+                    dialogScoreTicker.scorecardURL = dvrowMatch("matchScorecardURL").ToString
                     dialogScoreTicker.Show()
                     LoadingScore(True, dialogScoreTicker)
                 End If
@@ -270,7 +270,7 @@ Partial Public Class mainLiveCricket
             Dim uris As String() = uri.Split(",")
             For x As Integer = 0 To uris.Length
                 Try
-                    Dim mstream As MemoryStream = New MemoryStream
+                    Dim mstream As MemoryStream
                     Dim resHeader As WebHeaderCollection = Intrn.InternGeneral.GetHeader(uris(x))
                     For Each key As String In resHeader.AllKeys
                     Next
@@ -452,11 +452,11 @@ Partial Public Class mainLiveCricket
         req.UserAgent = Dec.commUserAgent
         req.KeepAlive = False
         Using response As HttpWebResponse = req.GetResponse
-            Dim rcb As Integer
+            Dim downloaded As Integer
             Dim boolWaiting As Boolean = False
             Dim buff(999) As Byte
-            Dim ds As dnState
-            Dim obj As Integer
+            Dim state As dnState
+            Dim state_downloaded As Integer
 
             Dim strm As Stream
             Try
@@ -466,39 +466,39 @@ Partial Public Class mainLiveCricket
                     If response.ContentLength <= 0 Then
                         boolWaiting = True
                         maxProgress = -1
-                        ds.size = maxProgress
+                        state.size = maxProgress
                     Else
                         maxProgress = response.ContentLength
-                        ds.size = maxProgress
+                        state.size = maxProgress
                     End If
 
                 Else
-                    ds.size = maxProgress
+                    state.size = maxProgress
                 End If
 
                 Do
-                    rcb = strm.Read(buff, 0, 1000)
-                    mstream.Write(buff, 0, rcb)
+                    downloaded = strm.Read(buff, 0, 1000)
+                    mstream.Write(buff, 0, downloaded)
 
                     If boolWaiting = True Then
-                        If obj >= 100 Then
-                            obj = 0
-                            ds.downloaded += rcb
+                        If state_downloaded >= 100 Then
+                            state_downloaded = 0
+                            state.downloaded += downloaded
                         Else
-                            obj += 5
-                            ds.downloaded += rcb
+                            state_downloaded += 5
+                            state.downloaded += downloaded
                         End If
                     Else
-                        If obj + rcb <= maxProgress Then
-                            obj += rcb
+                        If state_downloaded + downloaded <= maxProgress Then
+                            state_downloaded += downloaded
                         Else
                             maxProgress = maxProgress
                         End If
 
-                        ds.downloaded = obj
+                        state.downloaded = state_downloaded
                     End If
 
-                Loop Until rcb = 0
+                Loop Until downloaded = 0
                 strm.Close()
 
             Catch ex As Exception
@@ -573,10 +573,10 @@ Partial Public Class mainLiveCricket
     End Sub
 
     Private Sub tmrReconnect_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles tmrReconnect.Elapsed
-        Me.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New System.Windows.Forms.MethodInvoker(AddressOf customProc))
+        Me.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New System.Windows.Forms.MethodInvoker(AddressOf ReconnectCountdown))
     End Sub
 
-    Private Sub customProc()
+    Private Sub ReconnectCountdown()
         reconectGap -= 1
 
         If reconectGap = 1 Then

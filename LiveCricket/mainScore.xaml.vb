@@ -16,8 +16,8 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 
 Public Class mainScore
-    Public comcon As String = ""
-    Private _strRM As String, _strMatchStatus As String = ""
+    Public scorecardURL As String = ""
+    Private _strErrorLog As String, _strMatchStatus As String = ""
 
     Dim currDisplay As enum_currDisplayType = enum_currDisplayType.full
     Dim view As enum_ViewType
@@ -67,7 +67,7 @@ Public Class mainScore
         grdBottomTitle.Height = 0
 
         'First time Source Initialisation to add WndProc()
-        AddHandler SourceInitialized, AddressOf Window1_SourceInitialized
+        AddHandler SourceInitialized, AddressOf mainScore_SourceInitialized
     End Sub
 
     Private Sub mainScore_LayoutUpdated(sender As Object, e As System.EventArgs) Handles Me.LayoutUpdated
@@ -96,7 +96,7 @@ Public Class mainScore
         ' instead of after the first interval.
         CallRefreshTicker()
 
-        If common.AppCFG.UpdateFreqType <> 0 Then
+        If common.AppCFG.UpdateFreqType <> DBDec.enumUpdateDurationType.manual Then
             ' updateScoreTicker may already have created a one-shot timer during the call above.
             ' This assignment replaces it, and because the field is WithEvents, Elapsed is rewired
             ' to this repeating timer.
@@ -108,7 +108,7 @@ Public Class mainScore
         End If
     End Sub
 
-    Private Sub MyPMC(ByVal sender As Object, ByVal e As Microsoft.Win32.PowerModeChangedEventArgs)
+    Private Sub PowerModeChanged(ByVal sender As Object, ByVal e As Microsoft.Win32.PowerModeChangedEventArgs)
         If e.Mode = Microsoft.Win32.PowerModes.Suspend Then
             'Code to execute when Power is switched from Resume to other e.g. R => S, R = > Logoff
         End If
@@ -455,7 +455,7 @@ Public Class mainScore
             ' This is independent of the branch above. Any error carrying a log text raises this
             ' dialog as well.
             If errorLog <> "" Then
-                _strRM = errorLog
+                _strErrorLog = errorLog
                 If trmLiveCommentary IsNot Nothing Then trmLiveCommentary.Interval = 300000
                 guiMessage.guiMessageBox.Show("Unknown Error", "There is an unknown error while updating Score Ticker." & vbNewLine & vbNewLine & "Please report this error to the author's website." & vbNewLine & vbNewLine & "PS: Next automatic Score Ticker update will be after 5 mins, so please be patient.", "LiveCricket", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK)
             End If
@@ -480,7 +480,7 @@ Public Class mainScore
     Private Sub updateScoreTicker()
         ' Type 0 is manual mode. The refresh menu and tooltip appear, the timer is stopped and
         ' dropped, and a left click refreshes instead.
-        If common.AppCFG.UpdateFreqType = 0 Then
+        If common.AppCFG.UpdateFreqType = DBDec.enumUpdateDurationType.manual Then
             mnuRefreshTicker.Visibility = Windows.Visibility.Visible
             Me.ToolTip = "Click to Refresh"
             If trmLiveCommentary IsNot Nothing Then
@@ -508,12 +508,12 @@ Public Class mainScore
         AddHandler liveCommentary.LiveCommentaryError, AddressOf liveCommentary_LiveCommentaryError
         liveCommentary.AppVersion = My.Application.Info.Version.ToString
 
-        ' Offline mode reads from the stored offline URL. Online, an empty comcon means no fetch
-        ' and therefore neither an update nor an error event.
+        ' Offline mode reads from the stored offline URL. Online, an empty scorecardURL means no
+        ' fetch and therefore neither an update nor an error event.
         If DBDec.pubMain_Mode = DBDec.SoftwareMode.OFFLINE Then
             liveCommentary.FetchLiveCommentry(DBDec.pubMain_OfflineCommURL, True)
-        ElseIf comcon.Trim <> "" Then
-            liveCommentary.FetchLiveCommentry(comcon.Trim)
+        ElseIf scorecardURL.Trim <> "" Then
+            liveCommentary.FetchLiveCommentry(scorecardURL.Trim)
         End If
 
     End Sub
@@ -822,7 +822,7 @@ Public Class mainScore
             dialogScorecard.Activate()
         End If
         ' In manual mode a left click is the refresh trigger.
-        If common.AppCFG.UpdateFreqType = 0 Then
+        If common.AppCFG.UpdateFreqType = DBDec.enumUpdateDurationType.manual Then
             CallRefreshTicker()
         End If
     End Sub
@@ -836,7 +836,6 @@ Public Class mainScore
             currDisplay = enum_currDisplayType.half
             AutoHalfScoreTicker()
         ElseIf item.Header.ToString.ToLower = "detailed view" Then
-            Dim newValue As Boolean = item.IsChecked
             view = enum_ViewType.full
             currDisplay = enum_currDisplayType.full
             ShowScoreTicker()
@@ -991,13 +990,13 @@ Public Class mainScore
     Dim dialogFeedback As dialogFeedback
     Private Sub mnuContact_Click(sender As Object, e As RoutedEventArgs)
         dialogFeedback = New dialogFeedback
-        dialogFeedback.strBugReport = _strRM
+        dialogFeedback.strBugReport = _strErrorLog
         dialogFeedback.Owner = Me
         dialogFeedback.ShowDialog()
     End Sub
     Private Sub mnuReportProblem_Click(sender As Object, e As RoutedEventArgs)
         dialogFeedback = New dialogFeedback
-        dialogFeedback.strBugReport = _strRM
+        dialogFeedback.strBugReport = _strErrorLog
         dialogFeedback.tabReportBug.IsSelected = True
         dialogFeedback.Owner = Me
         dialogFeedback.ShowDialog()
@@ -1165,9 +1164,9 @@ Public Class mainScore
     ''' <summary>
     ''' The HwndSource exists only once the source is initialised, so the wheel hook is added here.
     ''' </summary>
-    Private Sub Window1_SourceInitialized(sender As Object, e As EventArgs)
-        Dim mainWindowSrc As System.Windows.Interop.HwndSource = TryCast(PresentationSource.FromVisual(Me), System.Windows.Interop.HwndSource)
-        mainWindowSrc.AddHook(AddressOf WndProc)
+    Private Sub mainScore_SourceInitialized(sender As Object, e As EventArgs)
+        Dim windowSrc As System.Windows.Interop.HwndSource = TryCast(PresentationSource.FromVisual(Me), System.Windows.Interop.HwndSource)
+        windowSrc.AddHook(AddressOf WndProc)
     End Sub
     Const WM_MOUSEWHEEL As Integer = &H20A  '522
     Const WM_NCLBUTTONUP As Integer = &HA2  '162
